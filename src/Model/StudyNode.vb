@@ -13,6 +13,12 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
     Public Shared Tree As AdvTree
     Public Shared SyncEnabled As Boolean = True
 
+    ''' <summary>A node showing obj; Nothing makes the Variables group node.</summary>
+    Public Sub New(ByVal obj As GenericObject)
+        MyBase.New()
+        Me.Tag = obj
+    End Sub
+
     Public Function GetObject() As GenericObject
         Return DirectCast(Me.Tag, GenericObject)
     End Function
