@@ -83,7 +83,7 @@ Public Class NodeRestorer
         qu.Enqueue(srootNode)
         Do While (qu.Count > 0)
             Model.StudyNode.SyncEnabled = False
-            qu.Peek.GetParentNode.SaveChildrenToObject()
+            If (Not qu.Peek.Parent Is Nothing) Then qu.Peek.GetParentNode.SaveChildrenToObject()
             Model.StudyNode.SyncEnabled = True
             Dim tmpNode As Model.StudyNode = qu.Peek
             ' Assigning the key to itself makes the image refresh.
@@ -97,6 +97,17 @@ Public Class NodeRestorer
 
     Public Sub New()
         pathList = New List(Of Integer)
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the node's index path and the node itself, serialized with its subtree and data.
+    ''' </summary>
+    Public Sub StoreNode(ByVal node As Model.StudyNode)
+        pathList = node.GetIndexPath()
+        nodeStream = New System.IO.MemoryStream
+        BusinessObjects.ContextClass.TrailSerialization = True
+        formatter.Serialize(nodeStream, node)
+        BusinessObjects.ContextClass.TrailSerialization = False
     End Sub
 
 #End Region
