@@ -73,15 +73,15 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
             ' variables.
             result = n.GetObject Is Nothing OrElse n.GetObject.HasSectionItems
         ElseIf Me.GetObjectType.Equals(GetType(CheckPoint)) Then
-            result = n.GetObject.HasSectionItems
+            result = Not n.GetObject Is Nothing AndAlso n.GetObject.HasSectionItems
         ElseIf Me.GetObjectType.Equals(GetType(Information)) Then
-            result = n.GetObject.HasSectionItems
+            result = Not n.GetObject Is Nothing AndAlso n.GetObject.HasSectionItems
         ElseIf Me.GetObjectType.Equals(GetType(Section)) Then
-            result = n.GetObjectType.Equals(GetType(Questionnaire))
+            result = Not n.GetObject Is Nothing AndAlso n.GetObjectType.Equals(GetType(Questionnaire))
         ElseIf Me.GetObjectType.Equals(GetType(Questionnaire)) Then
-            result = n.GetObjectType.Equals(GetType(QuestionnaireSet))
+            result = Not n.GetObject Is Nothing AndAlso n.GetObjectType.Equals(GetType(QuestionnaireSet))
         ElseIf Me.GetObjectType.Equals(GetType(QuestionnaireSet)) Then
-            result = n.GetObjectType.Equals(GetType(Study))
+            result = Not n.GetObject Is Nothing AndAlso n.GetObjectType.Equals(GetType(Study))
         Else
             result = False
         End If

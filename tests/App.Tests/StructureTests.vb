@@ -19,6 +19,8 @@ Public Class StructureTests
             Assert.True(questionnaire.CanDrop(questionnaireSet))
             Assert.False(questionnaire.CanDrop(study))
             Assert.True(questionnaireSet.CanDrop(study))
+            Assert.False(checkPoint.CanDrop(NodeAt(window, 0, 1, 1, 0)))
+            Assert.False(section.CanDrop(NodeAt(window, 0, 1, 0)))
         End Using
     End Sub
 
@@ -60,6 +62,7 @@ Public Class StructureTests
             Assert.False(window.MoveNode(NodeAt(window, 0, 1, 1), NodeAt(window, 0, 1, 2, 1)))
             Assert.False(window.MoveNode(NodeAt(window, 0, 1, 2, 4), NodeAt(window, 0, 1, 2, 4, 0)))
             Assert.False(window.MoveNode(NodeAt(window, 0, 1, 2, 4), NodeAt(window, 0, 1, 2, 0)))
+            Assert.False(window.MoveNode(NodeAt(window, 0, 1, 2, 4), NodeAt(window, 0, 1, 2, 0, 0)))
         End Using
     End Sub
 
