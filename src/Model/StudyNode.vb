@@ -233,7 +233,7 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
             If Me.GetObject.HasSectionItems Then Me.GetObject.SectionItems.Clear()
             Return
         End If
-        If Me.GetObject.HasVariables Then
+        If Me.GetObject.HasVariables AndAlso Me.Nodes(0).Tag Is Nothing Then
             Me.GetObject.Variables.Clear()
             ' The group is sorted first, so Variables keeps the displayed order.
             Me.Nodes(0).Nodes.Sort()
@@ -253,9 +253,8 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
         End If
         If Me.GetObject.HasSectionItems Then
             Me.GetObject.SectionItems.Clear()
-            ' When the object has variables, row 0 is the Variables group, so section items start
-            ' at row 1.
-            For row As Integer = CInt(IIf(Me.GetObject.HasVariables, 1, 0)) To Me.Nodes.Count - 1
+            ' When row 0 is the Variables group, section items start at row 1.
+            For row As Integer = CInt(IIf(Me.Nodes(0).Tag Is Nothing, 1, 0)) To Me.Nodes.Count - 1
                 ' Only types that derive directly from SectionItem pass this test.
                 If Me.Nodes(row).Tag.GetType.BaseType.Equals(GetType(SectionItem)) Then
                     Me.GetObject.SectionItems.Add(CType(Me.Nodes(row).Tag, SectionItem))
@@ -269,15 +268,15 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
             Next
         ElseIf Me.GetObjectType.Equals(GetType(Questionnaire)) Then
             CType(Me.GetObject, Questionnaire).Sections.Clear()
-            ' Row 0 is taken to be the Variables group, which Populate adds first when the object
-            ' has variables.
-            For row As Integer = 1 To Me.Nodes.Count - 1
+            ' Row 0 is skipped when it is the Variables group, which Populate adds first when the
+            ' object has variables.
+            For row As Integer = CInt(IIf(Me.Nodes(0).Tag Is Nothing, 1, 0)) To Me.Nodes.Count - 1
                 CType(Me.GetObject, Questionnaire).Sections.Add(CType(Me.Nodes(row).Tag, Section))
                 CType(Me.Nodes(row).Tag, Section).SetParent(Me.GetObject)
             Next
         ElseIf Me.GetObjectType.Equals(GetType(QuestionnaireSet)) Then
             CType(Me.GetObject, QuestionnaireSet).Questionnaires.Clear()
-            For row As Integer = 1 To Me.Nodes.Count - 1
+            For row As Integer = CInt(IIf(Me.Nodes(0).Tag Is Nothing, 1, 0)) To Me.Nodes.Count - 1
                 CType(Me.GetObject, QuestionnaireSet).Questionnaires.Add(CType(Me.Nodes(row).Tag, Questionnaire))
                 CType(Me.Nodes(row).Tag, Questionnaire).SetParent(Me.GetObject)
             Next
@@ -305,7 +304,8 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
                 ' gives 3.2.
                 ItemNumber = Me.GetParentNode.ItemNumber & "." & (Me.Index + 1).ToString
             Else
-                ItemNumber = Me.Index.ToString
+                ' Items are numbered from 1 after the Variables group, if there is one.
+                ItemNumber = (Me.Index + CInt(IIf(Me.GetParentNode.Nodes(0).Tag Is Nothing, 0, 1))).ToString
             End If
             CType(Me.GetObject, SectionItem).Number = ItemNumber
             Me.Text = Me.GetObject.ToString

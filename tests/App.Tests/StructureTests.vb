@@ -67,6 +67,24 @@ Public Class StructureTests
     End Sub
 
     <Fact>
+    Public Sub SavingANodeWithoutAVariablesGroupKeepsEveryChild()
+        Using window As MainWindow = OpenWindow()
+            Dim questionnaire As Questionnaire = DirectCast(NodeAt(window, 0, 1).GetObject, Questionnaire)
+            Dim rebuilt As New StudyNode(questionnaire)
+            rebuilt.Rebuild()
+            rebuilt.SaveChildrenToObject()
+            Assert.Equal({"First", "Second"}, questionnaire.Sections.Select(Function(s) s.Name))
+            Assert.Equal({"QV"}, questionnaire.Variables.Select(Function(v) v.VariableName))
+
+            Dim section As StudyNode = rebuilt.Nodes.Cast(Of StudyNode).Last
+            section.Nodes.Add(New StudyNode(questionnaire.Sections(1).SectionItems(0)))
+            section.SaveChildrenToObject()
+            Assert.Equal({"DIAB text"}, Names(questionnaire.Sections(1).SectionItems))
+            Assert.Equal("1 DIAB text", section.Nodes(0).Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DropConvertsBetweenQuestionsAndVariables()
         Using window As MainWindow = OpenWindow()
             Dim section As Section = DirectCast(NodeAt(window, 0, 1, 1).GetObject, Section)
