@@ -658,9 +658,9 @@ Public Class QuestionnaireXmlExporter
             sectionData.AppendChild(pathElement)
         End If
 
-        ' The number and encoded main text are combined through the format string TtA(12236).
+        ' The number and main text are combined through the format string TtA(12236).
         ' CreateCheckPoint uses the same format.
-        mainText.InnerText = String.Format(StringTable.TtA(12236), s.Number, EncodeHtml(s.MainText))
+        mainText.InnerText = String.Format(StringTable.TtA(12236), s.Number, s.MainText)
 
         sectionData.AppendChild(mainText)
         sectionData.AppendChild(lineBreak)
@@ -686,7 +686,7 @@ Public Class QuestionnaireXmlExporter
             sectionData.AppendChild(pathElement)
         End If
         ' The number, group text and main text are combined through the format string TtA(12256).
-        questionText.InnerText = String.Format(StringTable.TtA(12256), s.Number, EncodeHtml(s.GroupText), EncodeHtml(s.MainText))
+        questionText.InnerText = String.Format(StringTable.TtA(12256), s.Number, s.GroupText, s.MainText)
         sectionData.AppendChild(questionText)
 
         ' ScreenTemplate.ToLower() is evaluated even when VariableName is empty, so ScreenTemplate
@@ -727,7 +727,7 @@ Public Class QuestionnaireXmlExporter
             pathElement.AppendChild(CreateTextElement(GetItemPath(s)))
             sectionData.AppendChild(pathElement)
         End If
-        mainText.InnerText = String.Format(StringTable.TtA(12236), s.Number, EncodeHtml(s.MainText))
+        mainText.InnerText = String.Format(StringTable.TtA(12236), s.Number, s.MainText)
         sectionData.AppendChild(mainText)
         ' The condition is shown only if some text remains after the TtA(12300) occurrences are
         ' removed and the rest is trimmed.
@@ -807,7 +807,7 @@ Public Class QuestionnaireXmlExporter
                     ' The first option always shows the table name and carries a fixed value. The
                     ' real values follow it.
                     valueAttribute.Value = StringTable.TtA(12800)
-                    optionElement.InnerText = EncodeHtml(legalValueTable.Name)
+                    optionElement.InnerText = legalValueTable.Name
                     optionElement.Attributes.Append(valueAttribute)
                     selectElement.AppendChild(optionElement)
                     For Each item As LegalValueItem In legalValueTable.LegalValues
@@ -818,9 +818,9 @@ Public Class QuestionnaireXmlExporter
                             ' With DisplayQuestionnaireOption set, each option shows both its text
                             ' and its value.
                             If DisplayQuestionnaireOption Then
-                                optionElement.InnerText = EncodeHtml(String.Format(StringTable.TtA(12808), item.Text, item.Value.ToString()))
+                                optionElement.InnerText = String.Format(StringTable.TtA(12808), item.Text, item.Value.ToString())
                             Else
-                                optionElement.InnerText = EncodeHtml(item.Text)
+                                optionElement.InnerText = item.Text
                             End If
                             optionElement.Attributes.Append(valueAttribute)
                             selectElement.AppendChild(optionElement)
@@ -844,7 +844,7 @@ Public Class QuestionnaireXmlExporter
                         If DisplayHiddenItemsOption OrElse Not item.Hidden Then
                             Dim textElement As XmlElement = XmlOutput.CreateElement(StringTable.TtA(11656))
                             Dim lineBreak As XmlElement = XmlOutput.CreateElement(StringTable.TtA(11714))
-                            textElement.InnerText = EncodeHtml(item.Text)
+                            textElement.InnerText = item.Text
                             answerData.AppendChild(CreateIndentElement())
                             ' In this template the input value is the item's ShortName and no
                             ' group name is set.
@@ -882,11 +882,11 @@ Public Class QuestionnaireXmlExporter
                         If DisplayHiddenItemsOption OrElse Not item.Hidden Then
                             Dim textElement As XmlElement = XmlOutput.CreateElement(StringTable.TtA(11656))
                             Dim lineBreak As XmlElement = XmlOutput.CreateElement(StringTable.TtA(11714))
-                            textElement.InnerText = EncodeHtml(item.Text)
+                            textElement.InnerText = item.Text
                             answerData.AppendChild(CreateIndentElement())
                             ' In this template the input value is the item's Value, and the
-                            ' encoded table name is the group name.
-                            answerData.AppendChild(CreateInputElement(StringTable.TtA(12830), "", EncodeHtml(legalValueTable.Name), item.Value.ToString(), ""))
+                            ' table name is the group name.
+                            answerData.AppendChild(CreateInputElement(StringTable.TtA(12830), "", legalValueTable.Name, item.Value.ToString(), ""))
                             answerData.AppendChild(textElement)
                             If DisplayQuestionnaireOption Then
                                 answerData.AppendChild(CreateTextElement(StringTable.TtA(12844) & item.Value.ToString()))
@@ -948,7 +948,7 @@ Public Class QuestionnaireXmlExporter
         Dim size As Integer = 7 - level
         sizeAttribute.Value = size.ToString()
         headingElement.Attributes.Append(sizeAttribute)
-        textElement.InnerText = EncodeHtml(text)
+        textElement.InnerText = text
         headingElement.AppendChild(textElement)
         result.AppendChild(headingElement)
         result.AppendChild(firstBreak)
@@ -964,8 +964,8 @@ Public Class QuestionnaireXmlExporter
         Dim attr As XmlAttribute = XmlOutput.CreateAttribute(StringTable.TtA(12992))
         attr.Value = StringTable.TtA(13006)
         result.Attributes.Append(attr)
-        ' The text is encoded here, so callers pass raw text.
-        textElement.InnerText = EncodeHtml(text)
+        ' InnerText escapes the text, so callers pass raw text.
+        textElement.InnerText = text
         result.AppendChild(textElement)
         Return result
     End Function

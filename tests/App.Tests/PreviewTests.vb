@@ -31,6 +31,18 @@ Public Class PreviewTests
     End Sub
 
     <Fact>
+    Public Sub MarkupCharactersInTextsAreEscapedOnce()
+        Using window As MainWindow = OpenWindow(StudyXml().Replace("<Text>Yes</Text>", "<Text>Yes &amp; é</Text>").Replace("<Name>First</Name>", "<Name>First &lt;1&gt;</Name>"))
+            Options(window)(5).PerformClick()
+            window.StructureControl1.SelectedNode = NodeAt(window, 0, 1, 1, 2)
+            Dim page As New XmlDocument
+            page.Load(window.ShowPreview())
+            Assert.Equal({"YesNo", "Yes & é", "No"}, Texts(page, "_12770"))
+            Assert.Equal({"12104Visit_12104Baseline_12104First <1>_3392"}, Texts(page, "_12978"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HiddenValuesShowOnlyWithTheirOption()
         Using window As MainWindow = OpenWindow()
             Dim question As SectionItem = DirectCast(NodeAt(window, 0, 1, 1, 2).GetObject, SectionItem)
