@@ -398,8 +398,8 @@ Public Class QuestionnaireXmlExporter
             lineBreak = XmlOutput.CreateElement(StringTable.TtA(11714))
             legalValueTables.AppendChild(lineBreak)
             legalValueTables.AppendChild(separator)
-            legalValueTables.AppendChild(lineBreak)
-            legalValueTables.AppendChild(lineBreak)
+            legalValueTables.AppendChild(lineBreak.CloneNode(False))
+            legalValueTables.AppendChild(lineBreak.CloneNode(False))
             legalValueTables.AppendChild(DirectCast(CreateHeadingElement(1, StringTable.TtA(11974)), XmlNode))
             ' Tables are ordered by their ToString() result. The values inside each table are
             ' ordered by Text, not by Value.
