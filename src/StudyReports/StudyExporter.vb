@@ -657,9 +657,12 @@ Namespace StudyReports
 
             ' This template is copied without any replacement.
             reader = New StreamReader(strTemplateDir & StringTable.TtA(8900))
-            writer = New StreamWriter(strProjectDir & StringTable.TtA(8968), False, Encoding.UTF8)
-            writer.Write(reader.ReadToEnd)
-            reader.Close()
+            Try
+                writer = New StreamWriter(strProjectDir & StringTable.TtA(8968), False, Encoding.UTF8)
+                writer.Write(reader.ReadToEnd)
+            Finally
+                reader.Close()
+            End Try
             writer.Flush()
             writer.Close()
 
@@ -765,9 +768,12 @@ Namespace StudyReports
             writer.Close()
 
             reader = New StreamReader(strTemplateDir & StringTable.TtA(8900))
-            writer = New StreamWriter(strProjectDir & StringTable.TtA(8968), False, Encoding.UTF8)
-            writer.Write(reader.ReadToEnd)
-            reader.Close()
+            Try
+                writer = New StreamWriter(strProjectDir & StringTable.TtA(8968), False, Encoding.UTF8)
+                writer.Write(reader.ReadToEnd)
+            Finally
+                reader.Close()
+            End Try
             writer.Flush()
             writer.Close()
 
