@@ -72,16 +72,19 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
             ' A target without an object is the Variables group, which accepts questions and
             ' variables.
             result = n.GetObject Is Nothing OrElse n.GetObject.HasSectionItems
+        ElseIf n.GetObject Is Nothing Then
+            ' No other type fits into the Variables group.
+            result = False
         ElseIf Me.GetObjectType.Equals(GetType(CheckPoint)) Then
-            result = Not n.GetObject Is Nothing AndAlso n.GetObject.HasSectionItems
+            result = n.GetObject.HasSectionItems
         ElseIf Me.GetObjectType.Equals(GetType(Information)) Then
-            result = Not n.GetObject Is Nothing AndAlso n.GetObject.HasSectionItems
+            result = n.GetObject.HasSectionItems
         ElseIf Me.GetObjectType.Equals(GetType(Section)) Then
-            result = Not n.GetObject Is Nothing AndAlso n.GetObjectType.Equals(GetType(Questionnaire))
+            result = n.GetObjectType.Equals(GetType(Questionnaire))
         ElseIf Me.GetObjectType.Equals(GetType(Questionnaire)) Then
-            result = Not n.GetObject Is Nothing AndAlso n.GetObjectType.Equals(GetType(QuestionnaireSet))
+            result = n.GetObjectType.Equals(GetType(QuestionnaireSet))
         ElseIf Me.GetObjectType.Equals(GetType(QuestionnaireSet)) Then
-            result = Not n.GetObject Is Nothing AndAlso n.GetObjectType.Equals(GetType(Study))
+            result = n.GetObjectType.Equals(GetType(Study))
         Else
             result = False
         End If
