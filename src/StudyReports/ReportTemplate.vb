@@ -3,7 +3,7 @@ Imports System.Text
 Imports System.Web
 Imports BusinessObjects
 
-Namespace KX
+Namespace StudyReports
     ''' <summary>
     ''' The extra sheets of an exported workbook ("Web Page" layout): one for each legal value
     ''' table too long to list inline, numbered after sheet001, and the entries that the main
@@ -20,24 +20,24 @@ Namespace KX
         End Sub
 
         ''' <summary>The sheet name given to the table before, else Nothing.</summary>
-        Public Function V9m(ByVal table As LegalValuesTable) As String
+        Public Function GetSheetName(ByVal table As LegalValuesTable) As String
             Dim index As Integer = tables.IndexOf(table)
             If index < 0 Then Return Nothing
             Return sheetNames(index)
         End Function
 
         ''' <summary>True when a sheet already has the name, ignoring case as Excel does.</summary>
-        Public Function U9j(ByVal name As String) As Boolean
+        Public Function HasSheet(ByVal name As String) As Boolean
             Return sheetNames.Exists(Function(n) String.Equals(n, name, StringComparison.OrdinalIgnoreCase))
         End Function
 
         ''' <summary>Gives the table the next sheet, under the name.</summary>
-        Public Sub u9F(ByVal table As LegalValuesTable, ByVal name As String)
+        Public Sub AddSheet(ByVal table As LegalValuesTable, ByVal name As String)
             tables.Add(table)
             sheetNames.Add(name)
         End Sub
 
-        Public Function Y9B() As Integer
+        Public Function SheetCount() As Integer
             Return tables.Count
         End Function
 
@@ -54,32 +54,32 @@ Namespace KX
         End Function
 
         ''' <summary>The tab script's sheet names.</summary>
-        Public Function S9c() As String
+        Public Function TabScriptEntries() As String
             Return Entries(" c_rgszSh[{0}] = ""{1}"";")
         End Function
 
         ''' <summary>The workbook XML's worksheet entries.</summary>
-        Public Function H9u() As String
+        Public Function WorksheetEntries() As String
             Return Entries("   <x:ExcelWorksheet><x:Name>{1}</x:Name><x:WorksheetSource HRef=""{2}""/></x:ExcelWorksheet>")
         End Function
 
         ''' <summary>The main page's links to the sheet files.</summary>
-        Public Function g9s() As String
+        Public Function SheetLinks() As String
             Return Entries("<link id=""shLink"" href=""{2}"">")
         End Function
 
         ''' <summary>filelist.xml's entries.</summary>
-        Public Function J9D() As String
+        Public Function FileListEntries() As String
             Return Entries(" <o:File HRef=""{3}""/>")
         End Function
 
         ''' <summary>tabstrip.htm's cells.</summary>
-        Public Function e9q() As String
+        Public Function TabStripCells() As String
             Return Entries("<td nowrap><a href=""{3}"" target=""frSheet"">{1}</a></td>")
         End Function
 
         ''' <summary>Writes each sheet into projectDir, listing its table's texts and values.</summary>
-        Public Sub J9D(ByVal projectDir As String, ByVal templateDir As String)
+        Public Sub WriteSheets(ByVal projectDir As String, ByVal templateDir As String)
             Dim template As String = File.ReadAllText(Path.Combine(templateDir, ValueSheetTemplate))
             For i As Integer = 0 To tables.Count - 1
                 Dim rows As New StringBuilder

@@ -9,7 +9,7 @@ Namespace StudyReports
     ''' </summary>
     Public Class StudyExporter
         Private dataTableName As String
-        Private reportTemplate As KX.ReportTemplate
+        Private reportTemplate As ReportTemplate
         'Pfad zur cia Datei, die gespeichert werden soll.
         Private ciaFile As String
 
@@ -81,9 +81,10 @@ Namespace StudyReports
                 ' Tables with 16 or more legal values are not listed inline, and the text becomes
                 ' a sheet name instead. Exactly 15 values are still listed.
                 If lvTable.LegalValues.Count > 15 Then
-                    ' A name that V9m already yields for this table is kept as it is. Only when it
-                    ' is empty is a new one derived from lvTable.Name and passed to u9F.
-                    sheetName = CStr(reportTemplate.V9m(lvTable))
+                    ' A name that GetSheetName already yields for this table is kept as it is.
+                    ' Only when it is empty is a new one derived from lvTable.Name and passed to
+                    ' AddSheet.
+                    sheetName = reportTemplate.GetSheetName(lvTable)
                     If String.IsNullOrEmpty(sheetName) Then
                         sheetName = lvTable.Name.Replace(StringTable.TtA(3350), "").Replace(StringTable.TtA(3172), "").Replace(StringTable.TtA(3356), "").Replace(StringTable.TtA(3362), "").Replace(StringTable.TtA(3368), "").Replace(StringTable.TtA(3374), "").Replace(StringTable.TtA(3380), "")
                         ' Sheet names are capped at 31 characters. The loop below uses this length
@@ -96,9 +97,9 @@ Namespace StudyReports
                         If String.IsNullOrEmpty(sheetName) Then sheetName = StringTable.TtA(3386)
                         baseName = sheetName
 
-                        ' Appends a running counter until U9j no longer reports the name. For
+                        ' Appends a running counter until HasSheet no longer reports the name. For
                         ' example, base "Visits" is tried as "Visits1", then "Visits2".
-                        Do While reportTemplate.U9j(sheetName)
+                        Do While reportTemplate.HasSheet(sheetName)
                             ' A base already at the 31-character limit is shortened by the
                             ' counter's digit count, so the result stays 31 long. With counter 1
                             ' it keeps 30 characters plus "1"; with counter 10 it keeps 29 plus
@@ -111,7 +112,7 @@ Namespace StudyReports
                             counter += 1
                         Loop
 
-                        reportTemplate.u9F(lvTable, sheetName)
+                        reportTemplate.AddSheet(lvTable, sheetName)
                     End If
                     valuesText = sheetName
                 Else
@@ -174,9 +175,9 @@ Namespace StudyReports
         ''' <summary>
         ''' Checks item for entry Field check log
         ''' </summary>
-        Private Function checkItem(ByVal oQuestion As BusinessObjects.Question, ByRef dictUsedVariables As Dictionary(Of String, jR.ExportEntry), ByVal tableName As String, ByVal macroName As String, ByVal questionnaireName As String, ByVal sectionName As String) As Boolean
+        Private Function checkItem(ByVal oQuestion As BusinessObjects.Question, ByRef dictUsedVariables As Dictionary(Of String, ExportEntry), ByVal tableName As String, ByVal macroName As String, ByVal questionnaireName As String, ByVal sectionName As String) As Boolean
             Dim itemId As String
-            Dim Item As jR.ExportEntry
+            Dim Item As ExportEntry
             Dim checkOK As Boolean
 
             ' There are three layouts. A TtA(3398) template gets one entry per legal value, and a
@@ -196,15 +197,15 @@ Namespace StudyReports
                         If dictUsedVariables.ContainsKey(itemId) Then
                             update_gObj_with_currentItem(oQuestion, dictUsedVariables(itemId), tableName, macroName, questionnaireName, sectionName)
                         Else
-                            Item = New jR.ExportEntry
-                            Item.q98 = StringTable.TtA(3418) & tableName
-                            Item.s91 = StringTable.TtA(3258)
-                            Item.B9X = ""
-                            Item.f9V = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
-                            Item.D9p = String.Format(StringTable.TtA(3468), oQuestion.GroupText, oQuestion.MainText, lvItem.Text)
-                            Item.w9Y = ""
-                            Item.X9Z = itemId
-                            dictUsedVariables.Add(Item.X9Z, Item)
+                            Item = New ExportEntry
+                            Item.Tables = StringTable.TtA(3418) & tableName
+                            Item.DataType = StringTable.TtA(3258)
+                            Item.LegalValues = ""
+                            Item.Locations = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
+                            Item.Text = String.Format(StringTable.TtA(3468), oQuestion.GroupText, oQuestion.MainText, lvItem.Text)
+                            Item.Range = ""
+                            Item.VariableName = itemId
+                            dictUsedVariables.Add(Item.VariableName, Item)
                         End If
                     Next
                 End If
@@ -218,105 +219,105 @@ Namespace StudyReports
                 If dictUsedVariables.ContainsKey(itemId) Then
                     update_gObj_with_currentItem(oQuestion, dictUsedVariables(itemId), tableName, macroName, questionnaireName, sectionName)
                 Else
-                    Item = New jR.ExportEntry
-                    Item.q98 = StringTable.TtA(3418) & tableName
-                    Item.s91 = StringTable.TtA(3538)
-                    Item.B9X = ""
-                    Item.f9V = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
-                    Item.D9p = StringTable.TtA(3556)
-                    Item.w9Y = ""
-                    Item.X9Z = itemId
-                    dictUsedVariables.Add(Item.X9Z, Item)
+                    Item = New ExportEntry
+                    Item.Tables = StringTable.TtA(3418) & tableName
+                    Item.DataType = StringTable.TtA(3538)
+                    Item.LegalValues = ""
+                    Item.Locations = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
+                    Item.Text = StringTable.TtA(3556)
+                    Item.Range = ""
+                    Item.VariableName = itemId
+                    dictUsedVariables.Add(Item.VariableName, Item)
                 End If
 
                 itemId = oQuestion.VariableName & StringTable.TtA(3580)
                 If dictUsedVariables.ContainsKey(itemId) Then
                     update_gObj_with_currentItem(oQuestion, dictUsedVariables(itemId), tableName, macroName, questionnaireName, sectionName)
                 Else
-                    Item = New jR.ExportEntry
-                    Item.q98 = StringTable.TtA(3418) & tableName
-                    Item.s91 = StringTable.TtA(3538)
-                    Item.B9X = ""
-                    Item.f9V = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
-                    Item.D9p = StringTable.TtA(3596)
-                    Item.w9Y = ""
-                    Item.X9Z = itemId
-                    dictUsedVariables.Add(Item.X9Z, Item)
+                    Item = New ExportEntry
+                    Item.Tables = StringTable.TtA(3418) & tableName
+                    Item.DataType = StringTable.TtA(3538)
+                    Item.LegalValues = ""
+                    Item.Locations = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
+                    Item.Text = StringTable.TtA(3596)
+                    Item.Range = ""
+                    Item.VariableName = itemId
+                    dictUsedVariables.Add(Item.VariableName, Item)
                 End If
 
                 itemId = oQuestion.VariableName & StringTable.TtA(3620)
                 If dictUsedVariables.ContainsKey(itemId) Then
                     update_gObj_with_currentItem(oQuestion, dictUsedVariables(itemId), tableName, macroName, questionnaireName, sectionName)
                 Else
-                    Item = New jR.ExportEntry
-                    Item.q98 = StringTable.TtA(3418) & tableName
-                    Item.s91 = StringTable.TtA(3302)
-                    Item.B9X = ""
-                    Item.f9V = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
-                    Item.D9p = StringTable.TtA(3630)
-                    Item.w9Y = ""
-                    Item.X9Z = itemId
-                    dictUsedVariables.Add(Item.X9Z, Item)
+                    Item = New ExportEntry
+                    Item.Tables = StringTable.TtA(3418) & tableName
+                    Item.DataType = StringTable.TtA(3302)
+                    Item.LegalValues = ""
+                    Item.Locations = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
+                    Item.Text = StringTable.TtA(3630)
+                    Item.Range = ""
+                    Item.VariableName = itemId
+                    dictUsedVariables.Add(Item.VariableName, Item)
                 End If
 
                 itemId = oQuestion.VariableName & StringTable.TtA(3648)
                 If dictUsedVariables.ContainsKey(itemId) Then
                     update_gObj_with_currentItem(oQuestion, dictUsedVariables(itemId), tableName, macroName, questionnaireName, sectionName)
                 Else
-                    Item = New jR.ExportEntry
-                    Item.q98 = StringTable.TtA(3418) & tableName
-                    Item.s91 = StringTable.TtA(3302)
-                    Item.B9X = ""
-                    Item.f9V = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
-                    Item.D9p = StringTable.TtA(3658)
-                    Item.w9Y = ""
-                    Item.X9Z = itemId
-                    dictUsedVariables.Add(Item.X9Z, Item)
+                    Item = New ExportEntry
+                    Item.Tables = StringTable.TtA(3418) & tableName
+                    Item.DataType = StringTable.TtA(3302)
+                    Item.LegalValues = ""
+                    Item.Locations = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
+                    Item.Text = StringTable.TtA(3658)
+                    Item.Range = ""
+                    Item.VariableName = itemId
+                    dictUsedVariables.Add(Item.VariableName, Item)
                 End If
 
                 itemId = oQuestion.VariableName & StringTable.TtA(3676)
                 If dictUsedVariables.ContainsKey(itemId) Then
                     update_gObj_with_currentItem(oQuestion, dictUsedVariables(itemId), tableName, macroName, questionnaireName, sectionName)
                 Else
-                    Item = New jR.ExportEntry
-                    Item.q98 = StringTable.TtA(3418) & tableName
-                    Item.s91 = StringTable.TtA(3538)
-                    Item.B9X = ""
-                    Item.f9V = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
-                    Item.D9p = StringTable.TtA(3688)
-                    Item.w9Y = ""
-                    Item.X9Z = itemId
-                    dictUsedVariables.Add(Item.X9Z, Item)
+                    Item = New ExportEntry
+                    Item.Tables = StringTable.TtA(3418) & tableName
+                    Item.DataType = StringTable.TtA(3538)
+                    Item.LegalValues = ""
+                    Item.Locations = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
+                    Item.Text = StringTable.TtA(3688)
+                    Item.Range = ""
+                    Item.VariableName = itemId
+                    dictUsedVariables.Add(Item.VariableName, Item)
                 End If
 
                 itemId = oQuestion.VariableName & StringTable.TtA(3708)
                 If dictUsedVariables.ContainsKey(itemId) Then
                     update_gObj_with_currentItem(oQuestion, dictUsedVariables(itemId), tableName, macroName, questionnaireName, sectionName)
                 Else
-                    Item = New jR.ExportEntry
-                    Item.q98 = StringTable.TtA(3418) & tableName
-                    Item.s91 = StringTable.TtA(3538)
-                    Item.B9X = ""
-                    Item.f9V = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
-                    Item.D9p = StringTable.TtA(3720)
-                    Item.w9Y = ""
-                    Item.X9Z = itemId
-                    dictUsedVariables.Add(Item.X9Z, Item)
+                    Item = New ExportEntry
+                    Item.Tables = StringTable.TtA(3418) & tableName
+                    Item.DataType = StringTable.TtA(3538)
+                    Item.LegalValues = ""
+                    Item.Locations = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
+                    Item.Text = StringTable.TtA(3720)
+                    Item.Range = ""
+                    Item.VariableName = itemId
+                    dictUsedVariables.Add(Item.VariableName, Item)
                 End If
 
                 itemId = oQuestion.VariableName & StringTable.TtA(3740)
                 If dictUsedVariables.ContainsKey(itemId) Then
                     update_gObj_with_currentItem(oQuestion, dictUsedVariables(itemId), tableName, macroName, questionnaireName, sectionName)
                 Else
-                    Item = New jR.ExportEntry
-                    Item.q98 = StringTable.TtA(3418) & tableName
-                    Item.s91 = StringTable.TtA(3750)
-                    Item.B9X = ""
-                    Item.f9V = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
-                    Item.D9p = StringTable.TtA(3768)
-                    Item.w9Y = ""
-                    Item.X9Z = itemId
-                    dictUsedVariables.Add(Item.X9Z, Item)
+                    Item = New ExportEntry
+                    Item.Tables = StringTable.TtA(3418) & tableName
+                    Item.DataType = StringTable.TtA(3750)
+                    Item.LegalValues = ""
+                    Item.Locations = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
+                    Item.Text = StringTable.TtA(3768)
+                    Item.Range = ""
+                    Item.VariableName = itemId
+                    dictUsedVariables.Add(Item.VariableName, Item)
                 End If
 
                 checkOK = False
@@ -327,26 +328,26 @@ Namespace StudyReports
                     update_gObj_with_currentItem(oQuestion, dictUsedVariables(oQuestion.VariableName), tableName, macroName, questionnaireName, sectionName)
                     checkOK = False
                 Else
-                    Item = New jR.ExportEntry
-                    Item.q98 = StringTable.TtA(3418) & tableName
-                    Item.s91 = getDataTypeText(oQuestion)
-                    Item.B9X = getLegalValuesText(BusinessObjects.Study.GetLegalValuesByName(oQuestion.LegalValueTable))
-                    Item.f9V = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
-                    Item.D9p = String.Format(StringTable.TtA(3786), oQuestion.GroupText, oQuestion.MainText)
+                    Item = New ExportEntry
+                    Item.Tables = StringTable.TtA(3418) & tableName
+                    Item.DataType = getDataTypeText(oQuestion)
+                    Item.LegalValues = getLegalValuesText(BusinessObjects.Study.GetLegalValuesByName(oQuestion.LegalValueTable))
+                    Item.Locations = String.Format(StringTable.TtA(3428), macroName, questionnaireName, sectionName, oQuestion.Number)
+                    Item.Text = String.Format(StringTable.TtA(3786), oQuestion.GroupText, oQuestion.MainText)
                     ' The range format depends on which bounds are set: minimum only uses
                     ' TtA(3804), maximum only TtA(3830), and both use TtA(3856). With neither
-                    ' bound, w9Y is not assigned here.
+                    ' bound, Range is not assigned here.
                     If Not String.IsNullOrEmpty(oQuestion.AbsoluteMaximum) Or Not String.IsNullOrEmpty(oQuestion.AbsoluteMinimum) Then
                         If String.IsNullOrEmpty(oQuestion.AbsoluteMaximum) Then
-                            Item.w9Y = String.Format(StringTable.TtA(3804), oQuestion.AbsoluteMinimum)
+                            Item.Range = String.Format(StringTable.TtA(3804), oQuestion.AbsoluteMinimum)
                         ElseIf String.IsNullOrEmpty(oQuestion.AbsoluteMinimum) Then
-                            Item.w9Y = String.Format(StringTable.TtA(3830), oQuestion.AbsoluteMaximum)
+                            Item.Range = String.Format(StringTable.TtA(3830), oQuestion.AbsoluteMaximum)
                         Else
-                            Item.w9Y = String.Format(StringTable.TtA(3856), oQuestion.AbsoluteMinimum, oQuestion.AbsoluteMaximum)
+                            Item.Range = String.Format(StringTable.TtA(3856), oQuestion.AbsoluteMinimum, oQuestion.AbsoluteMaximum)
                         End If
                     End If
-                    Item.X9Z = oQuestion.VariableName
-                    dictUsedVariables.Add(Item.X9Z, Item)
+                    Item.VariableName = oQuestion.VariableName
+                    dictUsedVariables.Add(Item.VariableName, Item)
                     checkOK = True
                 End If
 
@@ -358,32 +359,32 @@ Namespace StudyReports
         ''' <summary>
         ''' Updates a given dictionary Entry for the cia check log file with information from template
         ''' </summary>
-        Private Sub update_gObj_with_currentItem(ByVal oQuestion As BusinessObjects.Question, ByVal item As jR.ExportEntry, ByVal tableName As String, ByVal macroName As String, ByVal questionnaireName As String, ByVal sectionName As String)
+        Private Sub update_gObj_with_currentItem(ByVal oQuestion As BusinessObjects.Question, ByVal item As ExportEntry, ByVal tableName As String, ByVal macroName As String, ByVal questionnaireName As String, ByVal sectionName As String)
             ' Appends with separators instead of replacing, so a variable used in several places
             ' lists every location and table in the order they were met. Later locations use
             ' TtA(3914), not the TtA(3428) of the first one.
-            item.f9V &= StringTable.TtA(3344) & String.Format(StringTable.TtA(3914), macroName, questionnaireName, sectionName, oQuestion.Number)
-            item.q98 &= StringTable.TtA(3966) & tableName
+            item.Locations &= StringTable.TtA(3344) & String.Format(StringTable.TtA(3914), macroName, questionnaireName, sectionName, oQuestion.Number)
+            item.Tables &= StringTable.TtA(3966) & tableName
         End Sub
 
-        Private Function getCheckTable(ByVal dictUsedVariables As Dictionary(Of String, jR.ExportEntry)) As String
+        Private Function getCheckTable(ByVal dictUsedVariables As Dictionary(Of String, ExportEntry)) As String
             Dim strFieldCheckTable As New StringBuilder
             Dim stbRow As StringBuilder
 
             ' Rows follow the dictionary's enumeration order, which Dictionary(Of TKey, TValue)
             ' does not guarantee to be insertion order.
-            For Each Item As jR.ExportEntry In dictUsedVariables.Values
+            For Each Item As ExportEntry In dictUsedVariables.Values
                 stbRow = New StringBuilder
                 stbRow.Append(StringTable.TtA(3990))
                 ' Placeholders are replaced one after another on the same builder. A field value
                 ' that contains a later placeholder would therefore be substituted too.
-                stbRow = stbRow.Replace(StringTable.TtA(5208), Item.X9Z)
-                stbRow = stbRow.Replace(StringTable.TtA(5240), Item.D9p)
-                stbRow = stbRow.Replace(StringTable.TtA(5264), Item.s91)
-                stbRow = stbRow.Replace(StringTable.TtA(5288), Item.B9X)
-                stbRow = stbRow.Replace(StringTable.TtA(5316), Item.w9Y)
-                stbRow = stbRow.Replace(StringTable.TtA(5334), Item.f9V)
-                stbRow = stbRow.Replace(StringTable.TtA(5358), Item.q98)
+                stbRow = stbRow.Replace(StringTable.TtA(5208), Item.VariableName)
+                stbRow = stbRow.Replace(StringTable.TtA(5240), Item.Text)
+                stbRow = stbRow.Replace(StringTable.TtA(5264), Item.DataType)
+                stbRow = stbRow.Replace(StringTable.TtA(5288), Item.LegalValues)
+                stbRow = stbRow.Replace(StringTable.TtA(5316), Item.Range)
+                stbRow = stbRow.Replace(StringTable.TtA(5334), Item.Locations)
+                stbRow = stbRow.Replace(StringTable.TtA(5358), Item.Tables)
                 strFieldCheckTable.Append(stbRow)
             Next
 
@@ -393,7 +394,7 @@ Namespace StudyReports
         ''' <summary>
         ''' checks item for cia module
         ''' </summary>
-        Private Sub checkItems(ByVal cItem As BusinessObjects.SectionItem, ByRef dictUsedVariables As Dictionary(Of String, jR.ExportEntry))
+        Private Sub checkItems(ByVal cItem As BusinessObjects.SectionItem, ByRef dictUsedVariables As Dictionary(Of String, ExportEntry))
             Dim macroName As String
             Dim questionnaireName As String
             Dim sectionName As String
@@ -432,7 +433,7 @@ Namespace StudyReports
 
         End Sub
 
-        Private Sub checkVariables(ByVal list As List(Of BusinessObjects.Variable), ByRef dictUsedVariables As Dictionary(Of String, jR.ExportEntry))
+        Private Sub checkVariables(ByVal list As List(Of BusinessObjects.Variable), ByRef dictUsedVariables As Dictionary(Of String, ExportEntry))
             Dim oQuestion As BusinessObjects.Question
             ' Declared once for the whole list, so a level not found for one variable keeps the
             ' name from the previous one.
@@ -455,82 +456,82 @@ Namespace StudyReports
             Next
         End Sub
 
-        Private Sub addResponseRow(ByVal oQuestion As BusinessObjects.Question, ByRef rows As List(Of xN.ResponseRow), ByVal macroName As String, ByVal questionnaireName As String, ByVal sectionName As String, ByVal tableName As String)
-            Dim row As xN.ResponseRow
+        Private Sub addResponseRow(ByVal oQuestion As BusinessObjects.Question, ByRef rows As List(Of ResponseRow), ByVal macroName As String, ByVal questionnaireName As String, ByVal sectionName As String, ByVal tableName As String)
+            Dim row As ResponseRow
 
-            row = New xN.ResponseRow
-            row.w9h = macroName
-            row.w9K = questionnaireName
-            row.q9b = sectionName
-            row.f9E = oQuestion.Number
-            row.q9x = getLegalValuesText(BusinessObjects.Study.GetLegalValuesByName(oQuestion.LegalValueTable))
+            row = New ResponseRow
+            row.MacroName = macroName
+            row.QuestionnaireName = questionnaireName
+            row.SectionName = sectionName
+            row.Number = oQuestion.Number
+            row.LegalValues = getLegalValuesText(BusinessObjects.Study.GetLegalValuesByName(oQuestion.LegalValueTable))
             ' IIf returns Object, hence ToString.
-            row.n9N = IIf(oQuestion.Required, StringTable.TtA(5404), StringTable.TtA(5414)).ToString
-            row.L95 = [Enum].GetName(GetType(BusinessObjects.VariableScopes), oQuestion.VariableScope)
-            row.N9R = tableName
-            row.y9g = String.Format(StringTable.TtA(3786), oQuestion.GroupText, oQuestion.MainText)
+            row.Required = IIf(oQuestion.Required, StringTable.TtA(5404), StringTable.TtA(5414)).ToString
+            row.VariableScope = [Enum].GetName(GetType(BusinessObjects.VariableScopes), oQuestion.VariableScope)
+            row.TableName = tableName
+            row.Text = String.Format(StringTable.TtA(3786), oQuestion.GroupText, oQuestion.MainText)
 
             If oQuestion.ScreenTemplate.ToLower = StringTable.TtA(3398).ToLower Then
-                row.C9G = ""
+                row.VariableNames = ""
                 For Each lvItem As BusinessObjects.LegalValueItem In BusinessObjects.Study.GetLegalValuesByName(oQuestion.LegalValueTable).LegalValues
-                    row.C9G &= oQuestion.VariableName & lvItem.ShortName & StringTable.TtA(5422)
+                    row.VariableNames &= oQuestion.VariableName & lvItem.ShortName & StringTable.TtA(5422)
                 Next
                 ' Drops a fixed 6 characters after the last name.
-                If Not String.IsNullOrEmpty(row.C9G) Then row.C9G = row.C9G.Remove(row.C9G.Length - 6)
+                If Not String.IsNullOrEmpty(row.VariableNames) Then row.VariableNames = row.VariableNames.Remove(row.VariableNames.Length - 6)
             ElseIf oQuestion.ScreenTemplate.ToLower = StringTable.TtA(3498).ToLower Then
                 ' These seven suffixes differ from the ones checkItem builds its keys with; only
                 ' TtA(3740) is shared.
-                row.C9G = oQuestion.VariableName & StringTable.TtA(5440)
-                row.C9G &= oQuestion.VariableName & StringTable.TtA(5470)
-                row.C9G &= oQuestion.VariableName & StringTable.TtA(5500)
-                row.C9G &= oQuestion.VariableName & StringTable.TtA(5524)
-                row.C9G &= oQuestion.VariableName & StringTable.TtA(5548)
-                row.C9G &= oQuestion.VariableName & StringTable.TtA(5574)
-                row.C9G &= oQuestion.VariableName & StringTable.TtA(3740)
+                row.VariableNames = oQuestion.VariableName & StringTable.TtA(5440)
+                row.VariableNames &= oQuestion.VariableName & StringTable.TtA(5470)
+                row.VariableNames &= oQuestion.VariableName & StringTable.TtA(5500)
+                row.VariableNames &= oQuestion.VariableName & StringTable.TtA(5524)
+                row.VariableNames &= oQuestion.VariableName & StringTable.TtA(5548)
+                row.VariableNames &= oQuestion.VariableName & StringTable.TtA(5574)
+                row.VariableNames &= oQuestion.VariableName & StringTable.TtA(3740)
             Else
-                row.C9G = oQuestion.VariableName
+                row.VariableNames = oQuestion.VariableName
             End If
 
-            row.E9L = getDataTypeText(oQuestion)
-            ' Same bound rules as in checkItem. With no bound set, h9v is not assigned here.
+            row.DataType = getDataTypeText(oQuestion)
+            ' Same bound rules as in checkItem. With no bound set, Range is not assigned here.
             If Not String.IsNullOrEmpty(oQuestion.AbsoluteMaximum) And Not String.IsNullOrEmpty(oQuestion.AbsoluteMinimum) Then
-                row.h9v = String.Format(StringTable.TtA(3856), oQuestion.AbsoluteMinimum, oQuestion.AbsoluteMaximum)
+                row.Range = String.Format(StringTable.TtA(3856), oQuestion.AbsoluteMinimum, oQuestion.AbsoluteMaximum)
             ElseIf String.IsNullOrEmpty(oQuestion.AbsoluteMaximum) And Not String.IsNullOrEmpty(oQuestion.AbsoluteMinimum) Then
-                row.h9v = String.Format(StringTable.TtA(3804), oQuestion.AbsoluteMinimum)
+                row.Range = String.Format(StringTable.TtA(3804), oQuestion.AbsoluteMinimum)
             ElseIf Not String.IsNullOrEmpty(oQuestion.AbsoluteMaximum) And String.IsNullOrEmpty(oQuestion.AbsoluteMinimum) Then
-                row.h9v = String.Format(StringTable.TtA(3830), oQuestion.AbsoluteMaximum)
+                row.Range = String.Format(StringTable.TtA(3830), oQuestion.AbsoluteMaximum)
             End If
 
             rows.Add(row)
         End Sub
 
-        Private Function getResponseTable(ByVal rows As List(Of xN.ResponseRow)) As String
+        Private Function getResponseTable(ByVal rows As List(Of ResponseRow)) As String
             Dim strResponseTable As New StringBuilder
             Dim stbRow As StringBuilder
 
-            For Each row As xN.ResponseRow In rows
+            For Each row As ResponseRow In rows
                 stbRow = New StringBuilder
                 stbRow.Append(StringTable.TtA(5600))
-                stbRow = stbRow.Replace(StringTable.TtA(8104), row.w9h)
-                stbRow = stbRow.Replace(StringTable.TtA(8144), row.w9K)
-                stbRow = stbRow.Replace(StringTable.TtA(8178), row.q9b)
-                stbRow = stbRow.Replace(StringTable.TtA(8200), row.f9E)
-                stbRow = stbRow.Replace(StringTable.TtA(8238), row.C9G)
-                stbRow = stbRow.Replace(StringTable.TtA(8272), row.y9g)
-                stbRow = stbRow.Replace(StringTable.TtA(8298), row.E9L)
+                stbRow = stbRow.Replace(StringTable.TtA(8104), row.MacroName)
+                stbRow = stbRow.Replace(StringTable.TtA(8144), row.QuestionnaireName)
+                stbRow = stbRow.Replace(StringTable.TtA(8178), row.SectionName)
+                stbRow = stbRow.Replace(StringTable.TtA(8200), row.Number)
+                stbRow = stbRow.Replace(StringTable.TtA(8238), row.VariableNames)
+                stbRow = stbRow.Replace(StringTable.TtA(8272), row.Text)
+                stbRow = stbRow.Replace(StringTable.TtA(8298), row.DataType)
                 ' TtA(5316) is the same range placeholder as in the check table.
-                stbRow = stbRow.Replace(StringTable.TtA(5316), row.h9v)
-                stbRow = stbRow.Replace(StringTable.TtA(8324), row.q9x)
-                stbRow = stbRow.Replace(StringTable.TtA(8354), row.n9N)
-                stbRow = stbRow.Replace(StringTable.TtA(8390), row.L95)
-                stbRow = stbRow.Replace(StringTable.TtA(8426), row.N9R)
+                stbRow = stbRow.Replace(StringTable.TtA(5316), row.Range)
+                stbRow = stbRow.Replace(StringTable.TtA(8324), row.LegalValues)
+                stbRow = stbRow.Replace(StringTable.TtA(8354), row.Required)
+                stbRow = stbRow.Replace(StringTable.TtA(8390), row.VariableScope)
+                stbRow = stbRow.Replace(StringTable.TtA(8426), row.TableName)
                 strResponseTable.Append(stbRow)
             Next
 
             Return strResponseTable.ToString
         End Function
 
-        Private Sub collectResponseRows(ByVal cItem As BusinessObjects.SectionItem, ByRef rows As List(Of xN.ResponseRow))
+        Private Sub collectResponseRows(ByVal cItem As BusinessObjects.SectionItem, ByRef rows As List(Of ResponseRow))
             Dim macroName As String
             Dim questionnaireName As String
             Dim sectionName As String
@@ -568,7 +569,7 @@ Namespace StudyReports
         ''' <param name="strCIAFile"></param>
         ''' <remarks></remarks>
         Public Sub ExportStudy(ByVal strCIAFile As String)
-            Dim dictUsedVariables As Dictionary(Of String, jR.ExportEntry)
+            Dim dictUsedVariables As Dictionary(Of String, ExportEntry)
             Dim output As StringBuilder
             Dim reader As StreamReader
             Dim writer As StreamWriter
@@ -579,10 +580,10 @@ Namespace StudyReports
             ' folder and every placeholder below.
             Me.ciaFile = strCIAFile
 
-            dictUsedVariables = New Dictionary(Of String, jR.ExportEntry)
-            ' Created before the traversal because getLegalValuesText calls V9m, U9j and u9F on
-            ' it. Everything read from it below therefore reflects those calls.
-            Me.reportTemplate = New KX.ReportTemplate(getStudyName)
+            dictUsedVariables = New Dictionary(Of String, ExportEntry)
+            ' Created before the traversal because getLegalValuesText calls GetSheetName, HasSheet
+            ' and AddSheet on it. Everything read from it below therefore reflects those calls.
+            Me.reportTemplate = New ReportTemplate(getStudyName)
 
             ' The project folder sits beside the chosen file and is named after the study.
             ' CreateDirectory also creates missing parent folders.
@@ -630,11 +631,11 @@ Namespace StudyReports
             output = output.Replace(StringTable.TtA(1756), getStudyName)
             output = output.Replace(StringTable.TtA(8582), getUserName)
             output = output.Replace(StringTable.TtA(8606), getTimeStamp)
-            ' The value of Y9B plus one is inserted.
-            output = output.Replace(StringTable.TtA(8620), (Me.reportTemplate.Y9B() + 1).ToString)
-            output = output.Replace(StringTable.TtA(8642), Me.reportTemplate.S9c())
-            output = output.Replace(StringTable.TtA(8690), Me.reportTemplate.H9u())
-            output = output.Replace(StringTable.TtA(8734), Me.reportTemplate.g9s())
+            ' The sheet count plus one is inserted.
+            output = output.Replace(StringTable.TtA(8620), (Me.reportTemplate.SheetCount() + 1).ToString)
+            output = output.Replace(StringTable.TtA(8642), Me.reportTemplate.TabScriptEntries())
+            output = output.Replace(StringTable.TtA(8690), Me.reportTemplate.WorksheetEntries())
+            output = output.Replace(StringTable.TtA(8734), Me.reportTemplate.SheetLinks())
 
             'Output Datei schreiben
             writer = New StreamWriter(Me.ciaFile, False, Encoding.UTF8)
@@ -648,7 +649,7 @@ Namespace StudyReports
             reader.Close()
 
             output = output.Replace(StringTable.TtA(1756), getStudyName)
-            output = output.Replace(StringTable.TtA(8834), Me.reportTemplate.J9d())
+            output = output.Replace(StringTable.TtA(8834), Me.reportTemplate.FileListEntries())
 
             writer = New StreamWriter(strProjectDir & StringTable.TtA(8870), False, Encoding.UTF8)
             writer.Write(output.ToString)
@@ -672,7 +673,7 @@ Namespace StudyReports
             reader.Close()
 
             output = output.Replace(StringTable.TtA(1756), getStudyName)
-            output = output.Replace(StringTable.TtA(9066), Me.reportTemplate.e9q())
+            output = output.Replace(StringTable.TtA(9066), Me.reportTemplate.TabStripCells())
 
             writer = New StreamWriter(strProjectDir & StringTable.TtA(9102), False, Encoding.UTF8)
             writer.Write(output.ToString)
@@ -695,7 +696,7 @@ Namespace StudyReports
             writer.Close()
 
             ' Called last, after every file in the project folder has been written.
-            Me.reportTemplate.J9D(strProjectDir, strTemplateDir)
+            Me.reportTemplate.WriteSheets(strProjectDir, strTemplateDir)
         End Sub
 
         ''' <summary>
@@ -704,7 +705,7 @@ Namespace StudyReports
         ''' <param name="strCIAFile"></param>
         ''' <remarks></remarks>
         Public Sub ExportStudySummary(ByVal strCIAFile As String)
-            Dim rows As List(Of xN.ResponseRow)
+            Dim rows As List(Of ResponseRow)
             Dim output As StringBuilder
             Dim reader As StreamReader
             Dim writer As StreamWriter
@@ -713,8 +714,8 @@ Namespace StudyReports
 
             Me.ciaFile = strCIAFile
 
-            rows = New List(Of xN.ResponseRow)
-            Me.reportTemplate = New KX.ReportTemplate(getStudyName)
+            rows = New List(Of ResponseRow)
+            Me.reportTemplate = New ReportTemplate(getStudyName)
 
             strProjectDir = New FileInfo(strCIAFile).DirectoryName & StringTable.TtA(3172) & getStudyName & StringTable.TtA(8454)
             strTemplateDir = System.Windows.Forms.Application.StartupPath & StringTable.TtA(8470)
@@ -743,10 +744,10 @@ Namespace StudyReports
             output = output.Replace(StringTable.TtA(1756), getStudyName)
             output = output.Replace(StringTable.TtA(8582), getUserName)
             output = output.Replace(StringTable.TtA(8606), getTimeStamp)
-            output = output.Replace(StringTable.TtA(8620), (Me.reportTemplate.Y9B() + 1).ToString)
-            output = output.Replace(StringTable.TtA(8642), Me.reportTemplate.S9c())
-            output = output.Replace(StringTable.TtA(8690), Me.reportTemplate.H9u())
-            output = output.Replace(StringTable.TtA(8734), Me.reportTemplate.g9s())
+            output = output.Replace(StringTable.TtA(8620), (Me.reportTemplate.SheetCount() + 1).ToString)
+            output = output.Replace(StringTable.TtA(8642), Me.reportTemplate.TabScriptEntries())
+            output = output.Replace(StringTable.TtA(8690), Me.reportTemplate.WorksheetEntries())
+            output = output.Replace(StringTable.TtA(8734), Me.reportTemplate.SheetLinks())
 
             'Output Datei schreiben
             writer = New StreamWriter(Me.ciaFile, False, Encoding.UTF8)
@@ -760,7 +761,7 @@ Namespace StudyReports
             reader.Close()
 
             output = output.Replace(StringTable.TtA(1756), getStudyName)
-            output = output.Replace(StringTable.TtA(8834), Me.reportTemplate.J9d())
+            output = output.Replace(StringTable.TtA(8834), Me.reportTemplate.FileListEntries())
 
             writer = New StreamWriter(strProjectDir & StringTable.TtA(8870), False, Encoding.UTF8)
             writer.Write(output.ToString)
@@ -783,7 +784,7 @@ Namespace StudyReports
             reader.Close()
 
             output = output.Replace(StringTable.TtA(1756), getStudyName)
-            output = output.Replace(StringTable.TtA(9066), Me.reportTemplate.e9q())
+            output = output.Replace(StringTable.TtA(9066), Me.reportTemplate.TabStripCells())
 
             writer = New StreamWriter(strProjectDir & StringTable.TtA(9102), False, Encoding.UTF8)
             writer.Write(output.ToString)
@@ -805,7 +806,7 @@ Namespace StudyReports
             writer.Flush()
             writer.Close()
 
-            Me.reportTemplate.J9D(strProjectDir, strTemplateDir)
+            Me.reportTemplate.WriteSheets(strProjectDir, strTemplateDir)
         End Sub
 
     End Class
