@@ -349,7 +349,7 @@ Public Class QuestionnaireXmlExporter
 
         legalValueTables.AppendChild(lineBreak)
         legalValueTables.AppendChild(separator)
-        legalValueTables.AppendChild(DirectCast(CreateHeadingElement(3, StringTable.TtA(11722)), XmlNode))
+        legalValueTables.AppendChild(CreateHeadingElement(3, StringTable.TtA(11722)))
 
         label.InnerText = StringTable.TtA(11768)
         ' This is the version of the running application, not of the study.
@@ -400,7 +400,7 @@ Public Class QuestionnaireXmlExporter
             legalValueTables.AppendChild(separator)
             legalValueTables.AppendChild(lineBreak.CloneNode(False))
             legalValueTables.AppendChild(lineBreak.CloneNode(False))
-            legalValueTables.AppendChild(DirectCast(CreateHeadingElement(1, StringTable.TtA(11974)), XmlNode))
+            legalValueTables.AppendChild(CreateHeadingElement(1, StringTable.TtA(11974)))
             ' Tables are ordered by their ToString() result. The values inside each table are
             ' ordered by Text, not by Value.
             GeneratedLegalTables.Sort(New Comparison(Of LegalValuesTable)(AddressOf CompareLegalValuesTables))
@@ -412,7 +412,7 @@ Public Class QuestionnaireXmlExporter
                 Dim sortedValues As List(Of LegalValueItem) = GetSortedLegalValues(legalTable, New Comparison(Of LegalValueItem)(AddressOf CompareLegalValueItemsByText))
                 tableAttribute.Value = StringTable.TtA(12030)
                 tableElement.Attributes.Append(tableAttribute)
-                legalValueTables.AppendChild(DirectCast(CreateHeadingElement(3, legalTable.Name), XmlNode))
+                legalValueTables.AppendChild(CreateHeadingElement(3, legalTable.Name))
                 headerCell.InnerText = StringTable.TtA(12036)
                 tableRow.AppendChild(headerCell)
                 headerCell = XmlOutput.CreateElement(StringTable.TtA(11676))
@@ -500,7 +500,7 @@ Public Class QuestionnaireXmlExporter
         attrOID.Value = String.Format(StringTable.TtA(12084), e.Guid.ToString().Replace(StringTable.TtA(12104), ""))
         studyData.Attributes.Append(attrOID)
         studyData.AppendChild(CreateIndentElement())
-        studyData.AppendChild(DirectCast(CreateHeadingElement(1, e.Name), XmlNode))
+        studyData.AppendChild(CreateHeadingElement(1, e.Name))
         CreateDebugOutputStep()
         For Each item As QuestionnaireSet In e.QuestionnarieSets
             ' A new break element is created for each set, so every set is followed by its own
@@ -521,20 +521,20 @@ Public Class QuestionnaireXmlExporter
         attrOID.Value = String.Format(StringTable.TtA(12084), e.Guid.ToString().Replace(StringTable.TtA(12104), ""))
         questionnaireSetData.Attributes.Append(attrOID)
         questionnaireSetData.AppendChild(CreateIndentElement())
-        questionnaireSetData.AppendChild(DirectCast(CreateHeadingElement(2, e.Name), XmlNode))
+        questionnaireSetData.AppendChild(CreateHeadingElement(2, e.Name))
         ' And does not short-circuit, so Variables.Count is evaluated even when HasVariables is
         ' False. Variables must not be Nothing.
         If e.HasVariables And IncludeVariablesOption And e.Variables.Count > 0 Then
             CreateDebugOutputStep()
             questionnaireSetData.AppendChild(CreateIndentElement())
-            questionnaireSetData.AppendChild(DirectCast(CreateHeadingElement(3, StringTable.TtA(12110)), XmlNode))
+            questionnaireSetData.AppendChild(CreateHeadingElement(3, StringTable.TtA(12110)))
             questionnaireSetData.AppendChild(CreateVariables(e.Variables))
             CleanDebugOutputStep()
         End If
         If DisplaySectionItemsOption Then
             CreateDebugOutputStep()
             questionnaireSetData.AppendChild(CreateIndentElement())
-            questionnaireSetData.AppendChild(DirectCast(CreateHeadingElement(3, StringTable.TtA(12150)), XmlNode))
+            questionnaireSetData.AppendChild(CreateHeadingElement(3, StringTable.TtA(12150)))
             questionnaireSetData.AppendChild(CreateVariables(SetInformationLabels))
             CleanDebugOutputStep()
         End If
@@ -557,19 +557,19 @@ Public Class QuestionnaireXmlExporter
         attrOID.Value = String.Format(StringTable.TtA(12084), q.Guid.ToString().Replace(StringTable.TtA(12104), ""))
         questionnaireData.Attributes.Append(attrOID)
         questionnaireData.AppendChild(CreateIndentElement())
-        questionnaireData.AppendChild(DirectCast(CreateHeadingElement(3, q.Name), XmlNode))
+        questionnaireData.AppendChild(CreateHeadingElement(3, q.Name))
         ' And evaluates all three parts, so q.Variables must not be Nothing.
         If q.HasVariables And IncludeVariablesOption And q.Variables.Count > 0 Then
             CreateDebugOutputStep()
             questionnaireData.AppendChild(CreateIndentElement())
-            questionnaireData.AppendChild(DirectCast(CreateHeadingElement(4, StringTable.TtA(12110)), XmlNode))
+            questionnaireData.AppendChild(CreateHeadingElement(4, StringTable.TtA(12110)))
             questionnaireData.AppendChild(CreateVariables(q.Variables))
             CleanDebugOutputStep()
         End If
         If DisplaySectionItemsOption Then
             CreateDebugOutputStep()
             questionnaireData.AppendChild(CreateIndentElement())
-            questionnaireData.AppendChild(DirectCast(CreateHeadingElement(4, StringTable.TtA(12150)), XmlNode))
+            questionnaireData.AppendChild(CreateHeadingElement(4, StringTable.TtA(12150)))
             questionnaireData.AppendChild(CreateVariables(QuestionnaireInformationLabels))
             CleanDebugOutputStep()
         End If
@@ -591,13 +591,13 @@ Public Class QuestionnaireXmlExporter
         attrOID.Value = String.Format(StringTable.TtA(12084), s.Guid.ToString().Replace(StringTable.TtA(12104), ""))
         sectionData.Attributes.Append(attrOID)
         sectionData.AppendChild(CreateIndentElement())
-        sectionData.AppendChild(DirectCast(CreateHeadingElement(4, s.Name), XmlNode))
+        sectionData.AppendChild(CreateHeadingElement(4, s.Name))
 
         ' And evaluates all three parts, so s.Variables must not be Nothing.
         If s.HasVariables And IncludeVariablesOption And s.Variables.Count > 0 Then
             CreateDebugOutputStep()
             sectionData.AppendChild(CreateIndentElement())
-            sectionData.AppendChild(DirectCast(CreateHeadingElement(5, StringTable.TtA(12110)), XmlNode))
+            sectionData.AppendChild(CreateHeadingElement(5, StringTable.TtA(12110)))
             sectionData.AppendChild(CreateVariables(s.Variables))
             CleanDebugOutputStep()
         End If
@@ -605,7 +605,7 @@ Public Class QuestionnaireXmlExporter
         If DisplaySectionItemsOption Then
             CreateDebugOutputStep()
             sectionData.AppendChild(CreateIndentElement())
-            sectionData.AppendChild(DirectCast(CreateHeadingElement(5, StringTable.TtA(12150)), XmlNode))
+            sectionData.AppendChild(CreateHeadingElement(5, StringTable.TtA(12150)))
             sectionData.AppendChild(CreateVariables(SectionInformationLabels))
             CleanDebugOutputStep()
         End If
@@ -935,9 +935,7 @@ Public Class QuestionnaireXmlExporter
     ''' <summary>
     ''' Element aufbauen.
     ''' </summary>
-    Private Shared Function CreateHeadingElement(level As Integer, text As String) As Object
-        ' The return type is Object, so every caller casts the result to XmlNode before appending
-        ' it.
+    Private Shared Function CreateHeadingElement(level As Integer, text As String) As XmlElement
         Dim textElement As XmlElement = XmlOutput.CreateElement(StringTable.TtA(12230))
         Dim headingElement As XmlElement = XmlOutput.CreateElement(StringTable.TtA(12966))
         Dim sizeAttribute As XmlAttribute = XmlOutput.CreateAttribute(StringTable.TtA(12890))
