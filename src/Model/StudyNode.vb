@@ -60,8 +60,7 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
     ''' </summary>
     Public Function CanDrop(ByVal n As StudyNode) As Boolean
         Dim result As Boolean
-        Dim CheckDebug As Boolean = n Is Nothing
-        If CheckDebug Then
+        If n Is Nothing Then
             Debug.Print("Null object passed.")
         ElseIf n.GetObject Is Nothing Then
             Debug.Print("Else Failure check")
@@ -265,7 +264,7 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
                 ElseIf Me.Nodes(row).Tag.GetType.Equals(GetType(Variable)) Then
                     ' A Variable dropped among section items is stored on the object as a
                     ' Question.
-                    Me.GetObject.SectionItems.Add(CType(CType(Me.Nodes(row).Tag, Variable).ToQuestion, SectionItem))
+                    Me.GetObject.SectionItems.Add(CType(Me.Nodes(row).Tag, Variable).ToQuestion)
                     CType(Me.Nodes(row).Tag, Variable).SetParent(Me.GetObject)
                 End If
             Next

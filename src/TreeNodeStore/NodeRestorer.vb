@@ -57,8 +57,7 @@ Public Class NodeRestorer
     Public Sub PlaceNodeAtPath(ByRef oTree As Model.StudyNode)
         ' An empty path means the stored node is the root, so the caller's tree reference is
         ' replaced.
-        Dim bEmptyList As Boolean = pathList.Count = 0
-        If (bEmptyList) Then
+        If pathList.Count = 0 Then
             oTree = Me.CachedNode
         ElseIf (pathList.Count = 1) Then
             oTree.Nodes(pathList.Item(0)) = Me.CachedNode
@@ -85,9 +84,8 @@ Public Class NodeRestorer
             Model.StudyNode.SyncEnabled = False
             If (Not qu.Peek.Parent Is Nothing) Then qu.Peek.GetParentNode.SaveChildrenToObject()
             Model.StudyNode.SyncEnabled = True
-            Dim tmpNode As Model.StudyNode = qu.Peek
             ' Assigning the key to itself makes the image refresh.
-            tmpNode.ImageKey = tmpNode.ImageKey
+            qu.Peek.ImageKey = qu.Peek.ImageKey
             For Each n As Model.StudyNode In qu.Peek.Nodes
                 qu.Enqueue(n)
             Next
