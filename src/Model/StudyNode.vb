@@ -256,7 +256,7 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
         If Me.GetObject.HasSectionItems Then
             Me.GetObject.SectionItems.Clear()
             ' When row 0 is the Variables group, section items start at row 1.
-            For row As Integer = CInt(IIf(Me.Nodes(0).Tag Is Nothing, 1, 0)) To Me.Nodes.Count - 1
+            For row As Integer = If(Me.Nodes(0).Tag Is Nothing, 1, 0) To Me.Nodes.Count - 1
                 ' Only types that derive directly from SectionItem pass this test.
                 If Me.Nodes(row).Tag.GetType.BaseType.Equals(GetType(SectionItem)) Then
                     Me.GetObject.SectionItems.Add(CType(Me.Nodes(row).Tag, SectionItem))
@@ -272,13 +272,13 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
             CType(Me.GetObject, Questionnaire).Sections.Clear()
             ' Row 0 is skipped when it is the Variables group, which Populate adds first when the
             ' object has variables.
-            For row As Integer = CInt(IIf(Me.Nodes(0).Tag Is Nothing, 1, 0)) To Me.Nodes.Count - 1
+            For row As Integer = If(Me.Nodes(0).Tag Is Nothing, 1, 0) To Me.Nodes.Count - 1
                 CType(Me.GetObject, Questionnaire).Sections.Add(CType(Me.Nodes(row).Tag, Section))
                 CType(Me.Nodes(row).Tag, Section).SetParent(Me.GetObject)
             Next
         ElseIf Me.GetObjectType.Equals(GetType(QuestionnaireSet)) Then
             CType(Me.GetObject, QuestionnaireSet).Questionnaires.Clear()
-            For row As Integer = CInt(IIf(Me.Nodes(0).Tag Is Nothing, 1, 0)) To Me.Nodes.Count - 1
+            For row As Integer = If(Me.Nodes(0).Tag Is Nothing, 1, 0) To Me.Nodes.Count - 1
                 CType(Me.GetObject, QuestionnaireSet).Questionnaires.Add(CType(Me.Nodes(row).Tag, Questionnaire))
                 CType(Me.Nodes(row).Tag, Questionnaire).SetParent(Me.GetObject)
             Next
@@ -307,7 +307,7 @@ Partial Public Class StudyNode : Inherits Node : Implements ISerializable
                 ItemNumber = Me.GetParentNode.ItemNumber & "." & (Me.Index + 1).ToString
             Else
                 ' Items are numbered from 1 after the Variables group, if there is one.
-                ItemNumber = (Me.Index + CInt(IIf(Me.GetParentNode.Nodes(0).Tag Is Nothing, 0, 1))).ToString
+                ItemNumber = (Me.Index + If(Me.GetParentNode.Nodes(0).Tag Is Nothing, 0, 1)).ToString
             End If
             CType(Me.GetObject, SectionItem).Number = ItemNumber
             Me.Text = Me.GetObject.ToString

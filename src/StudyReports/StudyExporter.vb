@@ -465,8 +465,7 @@ Namespace StudyReports
             row.SectionName = sectionName
             row.Number = oQuestion.Number
             row.LegalValues = getLegalValuesText(BusinessObjects.Study.GetLegalValuesByName(oQuestion.LegalValueTable))
-            ' IIf returns Object, hence ToString.
-            row.Required = IIf(oQuestion.Required, StringTable.TtA(5404), StringTable.TtA(5414)).ToString
+            row.Required = If(oQuestion.Required, StringTable.TtA(5404), StringTable.TtA(5414))
             row.VariableScope = [Enum].GetName(GetType(BusinessObjects.VariableScopes), oQuestion.VariableScope)
             row.TableName = tableName
             row.Text = String.Format(StringTable.TtA(3786), oQuestion.GroupText, oQuestion.MainText)
